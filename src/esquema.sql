@@ -1,0 +1,25 @@
+-- Tables and columns that the lookups of Principal.vb read, filter or insert.
+CREATE TABLE seccion (codigo INTEGER, nombre TEXT, coste REAL, precio REAL);
+CREATE TABLE Productos (codigo INTEGER, seccion INTEGER, coste REAL, precio REAL);
+CREATE TABLE Servicios (codigo INTEGER, seccion INTEGER);
+CREATE TABLE Familias (codigo INTEGER, seccion INTEGER);
+CREATE TABLE Cabecera_pack_spa (codigo INTEGER, seccion INTEGER);
+CREATE TABLE productostextil (codigopadre INTEGER, codigohijo TEXT, coste REAL);
+CREATE TABLE formapago (codigo INTEGER, nombre TEXT);
+CREATE TABLE cabecera_Bonos (num_factura INTEGER, num_sesiones INTEGER);
+CREATE TABLE Vales_descuento (num_factura_aplicado INTEGER);
+CREATE TABLE ventas_compartidas (num_factura INTEGER, cod_detalle INTEGER, tipo_venta TEXT, cod_empleado INTEGER);
+CREATE TABLE empleados (codigo INTEGER, nombre TEXT, apellidos TEXT);
+CREATE TABLE cabecera_pago (num_factura INTEGER, importe REAL);
+CREATE TABLE cabecera_abono (numero INTEGER, num_factura INTEGER);
+CREATE TABLE detalle_abono (num_abono INTEGER, codigo INTEGER, precio REAL);
+CREATE TABLE detalle_factura (num_factura INTEGER, codigo INTEGER, producto TEXT, precio REAL, tienda TEXT, codCamarero INTEGER, nombreCamarero TEXT);
+CREATE TABLE detalle_pago (num_pago INTEGER, importe REAL, fecha DATETIME);
+CREATE TABLE relaciones_Fijas (indice TEXT, datoa TEXT);
+CREATE TABLE traducciones (identificador INTEGER, caption TEXT, traduccion TEXT);
+CREATE TABLE clientes (codigo INTEGER, nombre TEXT, apellidos TEXT, cif TEXT, telefono TEXT, movil TEXT, poblacion TEXT);
+CREATE TABLE salones (codigo INTEGER, nombre TEXT);
+CREATE TABLE promociones (numero INTEGER, descripcion TEXT);
+CREATE TABLE cabecera_factura (numero INTEGER, cliente INTEGER, camarero TEXT, hora DATETIME, total REAL);
+CREATE TABLE cabecera_factura_temp (numero INTEGER, camarero TEXT, hora DATETIME, total REAL);
+CREATE TABLE cabecera_factura_anulaciones (numero INTEGER, camarero TEXT, hora DATETIME, total REAL);
