@@ -129,6 +129,7 @@ Module Principal
         rsSeccion = bd.ConsultaBD(sSQL)
         ' Only the first matching row is used; no match returns "".
         If rsSeccion.Read Then nombreSeccion = rsSeccion("nombre")
+        rsSeccion.Close()
         Return nombreSeccion
     End Function
 
@@ -153,6 +154,7 @@ Module Principal
         rsCoste = bd.ConsultaBD(sSQL)
         ' Returns 0 when neither query finds a row.
         If rsCoste.Read Then coste = rsCoste("coste")
+        rsCoste.Close()
         Return coste
     End Function
 
@@ -181,6 +183,7 @@ Module Principal
         ' Takes num_sesiones from the first bonus header for the invoice, or 0 when the invoice
         ' has none.
         If rsSesiones.Read Then numero = rsSesiones("num_sesiones")
+        rsSesiones.Close()
         Return numero
 
     End Function
@@ -195,6 +198,7 @@ Module Principal
         ' Reports True when at least one voucher row records this invoice as the one it was
         ' applied to; the values read are not used.
         If rsVales.Read Then aplicado = True
+        rsVales.Close()
         Return aplicado
     End Function
 
@@ -216,6 +220,7 @@ Module Principal
             ' for example, nombre X with apellidos Yz gives "X Y,". A null surname adds no letter.
             nombres = nombres & rsEmp("nombre") & " " & Left(IIf(IsDBNull(rsEmp("apellidos")), "", rsEmp("apellidos")), 1) & ","
         End While
+        rsEmp.Close()
         ' Removes the trailing comma, so two employees give "X Y,W Z" and no rows give "".
         If nombres.Length > 0 Then nombres = nombres.Substring(0, nombres.Length - 1)
 
@@ -246,6 +251,7 @@ Module Principal
             codigos = codigos & "," & rsEmp("cod_empleado")
             cadenaNombres = cadenaNombres & "," & rsEmp("nomEmpleado")
         End While
+        rsEmp.Close()
         If codigos.Length > 0 Then
             codigos = Mid(codigos, 2)
             cadenaNombres = Mid(cadenaNombres, 2)
@@ -273,6 +279,7 @@ Module Principal
             deuda = True
             importeDeuda = IIf(IsDBNull(rsDeuda("importe")), 0, rsDeuda("importe"))
         End If
+        rsDeuda.Close()
         Return deuda
     End Function
 
@@ -289,6 +296,7 @@ Module Principal
         ' Takes the price of the first credit-note detail line that matches both the item code and
         ' the invoice; no row or a null price gives 0.
         If rsAbono.Read Then imp = IIf(IsDBNull(rsAbono("precio")), 0, rsAbono("precio"))
+        rsAbono.Close()
 
         Return imp
     End Function
@@ -307,6 +315,7 @@ Module Principal
             ' Each product is prefixed with " / ", so two lines build " / A / B".
             descripcionDeuda = descripcionDeuda & " / " & rsDesc("producto")
         End While
+        rsDesc.Close()
         ' Mid from position 4 drops the leading three-character separator, turning " / A / B" into
         ' "A / B"; with no rows the string stays "".
         descripcionDeuda = Mid(descripcionDeuda, 4)
@@ -324,6 +333,7 @@ Module Principal
         rsTotal = bd.ConsultaBD(sSQL)
         ' SUM over no rows yields null, which becomes 0.
         If rsTotal.Read Then total = IIf(IsDBNull(rsTotal("totalPagado")), 0, rsTotal("totalPagado"))
+        rsTotal.Close()
         Return total
     End Function
 
@@ -339,6 +349,7 @@ Module Principal
         rsFecha = bd.ConsultaBD(sSQL)
 
         If rsFecha.Read Then fecha = IIf(IsDBNull(rsFecha("ultimoPago")), "1/1/2000", rsFecha("ultimoPago"))
+        rsFecha.Close()
         Return fecha
     End Function
 
@@ -362,6 +373,7 @@ Module Principal
                 correcto = IIf(rs("datoa") = "SI", True, False)
             End If
         End If
+        rs.Close()
         Return correcto
 
     End Function
@@ -387,6 +399,7 @@ Module Principal
             ' it and keeps returning the original until traduccion is filled in.
             añadirCaptionTraducciones(bd, origen)
         End If
+        rsExisteTraduccion.Close()
 
         Return traducido
     End Function
@@ -570,6 +583,7 @@ Module Principal
         rsSeccion = bd.ConsultaBD(sSQL)
         ' Returns "" when no section has that code.
         If rsSeccion.Read Then nombre = rsSeccion("nombre")
+        rsSeccion.Close()
 
         Return nombre
     End Function
@@ -629,12 +643,14 @@ Module Principal
     Public Function ObtenerNomClienteYCodigoxCodigo(bd As UtilidadesNet.ConexionNet, ByVal cod As Long, ByRef codigo As String) As String
         Dim sSQL As String
         Dim rsCliente As OleDbDataReader
-        ' "Cliente Generico" is returned when no client row matches the code.
+        ' "Cliente Generico" is returned when no client row matches the code; codigo is then
+        ' left unchanged.
         Dim nombre As String = "Cliente Generico"
         sSQL = "Select Nombre,Apellidos from clientes where codigo = " & cod
         rsCliente = bd.ConsultaBD(sSQL)
         If rsCliente.Read Then
             nombre = rsCliente("nombre") & " " & rsCliente("apellidos")
+            codigo = cod
         End If
         rsCliente.Close()
         ObtenerNomClienteYCodigoxCodigo = nombre
@@ -701,6 +717,7 @@ Module Principal
             ' becomes "Eliminada". If that also fails, the defaults remain and estado keeps
             ' "Cobrada" or "Abierta".
             sSQL = "Select camarero,hora,total   from cabecera_factura_anulaciones where numero = " & Val(numVenta)
+            rsEst.Close()
             rsEst = bd.ConsultaBD(sSQL)
             If rsEst.Read Then
                 nomCamarero = rsEst("camarero")
