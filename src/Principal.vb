@@ -160,7 +160,7 @@ Module Principal
 
     Friend Function obtenerNomFormaPagoXCodigo(bd As UtilidadesNet.ConexionNet, codigo As Long) As String
         Dim rsNomFormaPago As OleDbDataReader
-        Dim sSQL As String = ""
+        Dim sSQL As String
         Dim nombre As String = ""
 
         sSQL = "Select nombre from formapago where codigo = " & codigo
@@ -480,7 +480,6 @@ Module Principal
 
     Public Function obtenerNombreZona(ByVal bd As UtilidadesNet.ConexionNet, ByVal zona As String) As String
         ' Obtiene el nombre de la zona seleccionada
-        Dim sSQL As String
         Dim rsloc As OleDbDataReader
         obtenerNombreZona = ""
         ' An empty zone code returns "" without querying the database.
@@ -746,7 +745,6 @@ Module Principal
         Dim rsDescuento As OleDbDataReader
         Dim sSQL As String
         Dim descuento As Double = 0
-        sSQL = ""
         ' Sums the prices of this sale's lines with codigo -99; no rows gives a null sum, which
         ' becomes 0.
         sSQL = "Select sum(Detalle_Factura.Precio) as total  " _
@@ -768,7 +766,6 @@ Module Principal
         Dim txt As String = ""
         Dim resultado As Boolean = False
 
-        sSQL = ""
         sSQL = "Select Detalle_Factura.codCamarero,  Detalle_Factura.nombreCamarero  " _
                & " From Detalle_factura  " _
                & "Where detalle_factura.num_factura = " & numventa
