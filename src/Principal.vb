@@ -729,16 +729,9 @@ Module Principal
     End Sub
 
     Friend Function ObtenerNombreMesXNumero(mes As Integer) As String
-        Dim resultado As String
-        Dim fechaTemp As Date
-
-        resultado = ""
         ' Only the month matters; year and day are fixed, and a month outside 1 to 12 makes the
         ' Date constructor throw. Format "MMMM" gives the full month name in the current culture.
-        fechaTemp = New Date(2000, mes, 1)
-        resultado = Format(fechaTemp, "MMMM")
-
-        Return resultado
+        Return Format(New Date(2000, mes, 1), "MMMM")
     End Function
 
     Public Function obtenerDescuentoXNumero(bd As UtilidadesNet.ConexionNet, numventa As Long) As Double
