@@ -370,7 +370,7 @@ Module Principal
             If Not IsDBNull(rs("datoa")) Then
                 ' A non-null datoa gives True only when it equals "SI"; a missing row or a null
                 ' value keeps the default True.
-                correcto = IIf(rs("datoa") = "SI", True, False)
+                correcto = rs("datoa") = "SI"
             End If
         End If
         rs.Close()
