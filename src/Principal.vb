@@ -619,7 +619,7 @@ Module Principal
     Public Function ObtenerNomTlfYPobxCodigo(bd As UtilidadesNet.ConexionNet, ByVal cod As Long, ByRef tlf1 As String, ByRef tlf2 As String) As String
         Dim sSQL As String
         Dim rsCliente As OleDbDataReader
-        Dim nombre As String = ""
+        Dim poblacion As String = ""
         tlf1 = ""
         tlf2 = ""
 
@@ -630,13 +630,13 @@ Module Principal
             sSQL = "Select Telefono, movil, Poblacion from clientes where codigo = " & cod
             rsCliente = bd.ConsultaBD(sSQL)
             If rsCliente.Read Then
-                nombre = IIf(IsDBNull(rsCliente("Poblacion")), "", rsCliente("Poblacion"))
+                poblacion = IIf(IsDBNull(rsCliente("Poblacion")), "", rsCliente("Poblacion"))
                 tlf1 = IIf(IsDBNull(rsCliente("telefono")), "", rsCliente("telefono"))
                 tlf2 = IIf(IsDBNull(rsCliente("movil")), "", rsCliente("movil"))
             End If
             rsCliente.Close()
         End If
-        ObtenerNomTlfYPobxCodigo = nombre
+        ObtenerNomTlfYPobxCodigo = poblacion
     End Function
 
     Public Function ObtenerNomClienteYCodigoxCodigo(bd As UtilidadesNet.ConexionNet, ByVal cod As Long, ByRef codigo As String) As String
