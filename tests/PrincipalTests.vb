@@ -1,4 +1,4 @@
-' One test for each job of ../shared/JOBS.md, then the rules that the jobs rest on, on a SQLite
+' One test for each kind of lookup, then the rules that the lookups rest on, on a SQLite
 ' database made from src/esquema.sql with the rows that each test inserts.
 Imports System.Globalization
 Imports System.IO
@@ -21,14 +21,12 @@ Public Class PrincipalTests
         "insert into cabecera_factura (numero, cliente) values (40, 9)",
         "insert into empleados values (4, 'Ana', 'Ruiz'), (7, 'Luis', 'Gil')"}
 
-    ' Job 1
     <Fact> Public Sub SeccionDeUnItemYDeUnCodigo()
         Dim bd = Base("insert into seccion (codigo, nombre) values (1, 'Peluqueria')", "insert into Servicios values (12, 1)")
         Assert.Equal("Peluqueria", ObtenerSeccionxItem(bd, 12, "S"))
         Assert.Equal("Peluqueria", ObtenerSeccionxCodigo(bd, 1))
     End Sub
 
-    ' Job 2
     <Fact> Public Sub NombreYCodigoDeLaFamilia()
         Dim bd = Base("insert into seccion (codigo, nombre) values (1, 'Bebidas')", "insert into Productos (codigo, seccion) values (20, 1)")
         Dim codFamilia As String = ""
@@ -36,7 +34,6 @@ Public Class PrincipalTests
         Assert.Equal("1", codFamilia)
     End Sub
 
-    ' Job 3
     <Fact> Public Sub CostesYPrecios()
         Dim bd = Base("insert into Productos values (20, 1, 3.5, 6)", "insert into productostextil values (20, 'M', 4)",
                       "insert into seccion values (2, 'Menu', 8, 15)")
@@ -50,22 +47,18 @@ Public Class PrincipalTests
         Assert.Equal(15.0, precio)
     End Sub
 
-    ' Job 4
     <Fact> Public Sub NombreDeLaFormaDePago()
         Assert.Equal("Tarjeta", obtenerNomFormaPagoXCodigo(Base("insert into formapago values (1, 'Tarjeta')"), 1))
     End Sub
 
-    ' Job 5
     <Fact> Public Sub SesionesDeUnBono()
         Assert.Equal(10, ObtenerNumSesionesBono(Base("insert into cabecera_Bonos values (30, 10)"), 30))
     End Sub
 
-    ' Job 6
     <Fact> Public Sub ValeDeDescuentoAplicado()
         Assert.True(ValeDescuentoAplicado(Base("insert into Vales_descuento values (30)"), 30))
     End Sub
 
-    ' Job 7
     <Fact> Public Sub EmpleadosDeUnaVentaCompartida()
         Dim bd = Base(Clientes(2), "insert into ventas_compartidas values (100, 1, 'S', 7), (100, 1, 'S', 4), (100, 2, 'S', 4)")
         Dim nombres As String = ""
@@ -74,7 +67,6 @@ Public Class PrincipalTests
         Assert.Equal("Ana Ruiz,Luis Gil", nombres)
     End Sub
 
-    ' Job 8
     <Fact> Public Sub CuentaCompartida()
         Dim bd = Base("insert into detalle_factura (num_factura, codCamarero, nombreCamarero) values (50, 1, 'Eva'), (50, 2, 'Pau'), (50, 2, 'Pau')")
         Dim nombre As String = ""
@@ -82,7 +74,6 @@ Public Class PrincipalTests
         Assert.Equal("Venta Compartida entre Eva / Pau", nombre)
     End Sub
 
-    ' Job 9
     <Fact> Public Sub Deudas()
         Dim bd = Base("insert into cabecera_pago values (60, 25.5)",
                       "insert into detalle_factura (num_factura, producto, tienda) values (60, 'Corte', 'Centro'), (60, 'Tinte', 'Norte')",
@@ -96,30 +87,26 @@ Public Class PrincipalTests
         Assert.Equal(New Date(2024, 4, 2), obtenerUltimoPagoxNumPago(bd, 70))
     End Sub
 
-    ' Job 10
     <Fact> Public Sub ImporteDeUnAbono()
         Dim bd = Base("insert into cabecera_abono values (5, 80)", "insert into detalle_abono values (5, 12, 9.5), (5, 13, 2)")
         Assert.Equal(9.5, ImporteAbono(bd, 80, 12))
     End Sub
 
-    ' Job 11 and its rule: only "SI" permits; a missing row keeps True.
+    ' Only "SI" permits; a missing row keeps True.
     <Fact> Public Sub PermiteListadoVariosDias()
         Assert.False(ObtenerPermiteListadoVariosDias(Base("insert into relaciones_Fijas values ('PermiteListadoVariosDias', 'NO')")))
         Assert.True(ObtenerPermiteListadoVariosDias(Base("insert into relaciones_Fijas values ('PermiteListadoVariosDias', 'SI')")))
         Assert.True(ObtenerPermiteListadoVariosDias(Base()))
     End Sub
 
-    ' Job 12
     <Fact> Public Sub TraduceUnCaption()
         Assert.Equal("Hello", traducirTexto(Base("insert into traducciones values (1, 'Hola', 'Hello')"), "Hola"))
     End Sub
 
-    ' Job 13
     <Fact> Public Sub Iniciales()
         Assert.Equal("Ana M. R.", ObtenerIniciales("Ana Maria Ruiz Gil"))
     End Sub
 
-    ' Job 14
     <Fact> Public Sub DatosDelCliente()
         Dim bd = Base(Clientes)
         Dim tlf As String = "", tlf2 As String = "", nif As String = "", codigo As String = ""
@@ -133,17 +120,15 @@ Public Class PrincipalTests
         Assert.Equal("123A", nif)
     End Sub
 
-    ' Job 15
     <Fact> Public Sub NombreDeLaZona()
         Assert.Equal("Terraza", obtenerNombreZona(Base("insert into salones values (3, 'Terraza')"), "3"))
     End Sub
 
-    ' Job 16
     <Fact> Public Sub Repartidor()
         Assert.Equal("Ana Ruiz", cLocalizarRepartidor(Base(Clientes(2)), 4))
     End Sub
 
-    ' Job 17 and its rule: codes 3 and 4 have fixed names, whatever the table holds.
+    ' Codes 3 and 4 have fixed names, whatever the table holds.
     <Fact> Public Sub NombreDeLaPromocion()
         Dim bd = Base("insert into promociones values (1, '2x1'), (3, 'Otra')")
         Assert.Equal("2x1", obtenerNomPromocion(bd, 1))
@@ -151,7 +136,6 @@ Public Class PrincipalTests
         Assert.Equal("Unidades x Importe", obtenerNomPromocion(bd, 4))
     End Sub
 
-    ' Job 18
     <Fact> Public Sub DatosDeUnPedido()
         Dim bd = Base("insert into cabecera_factura values (40, 9, 'Eva', '2024-05-01 13:30:00', 22.5)",
                       "insert into cabecera_factura_temp values (41, 'Pau', '2024-05-01 14:00:00', 8)")
@@ -162,12 +146,10 @@ Public Class PrincipalTests
         Assert.Equal(("Pau", 8.0, "Abierta"), (camarero, total, estado))
     End Sub
 
-    ' Job 19
     <Fact> Public Sub NombreDelMes()
         Assert.Equal(CultureInfo.CurrentCulture.DateTimeFormat.GetMonthName(3), ObtenerNombreMesXNumero(3))
     End Sub
 
-    ' Job 20
     <Fact> Public Sub DescuentoDeUnaVenta()
         Dim bd = Base("insert into detalle_factura (num_factura, codigo, precio) values (100, -99, -5), (100, -99, -2.5), (100, 12, 30)")
         Assert.Equal(7.5, obtenerDescuentoXNumero(bd, 100))
